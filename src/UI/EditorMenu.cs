@@ -12,7 +12,6 @@
 using System.Linq;
 using System;
 using Microsoft.Xna.Framework;
-using Fish.Splines;
 using Fish.Patterns;
 
 namespace Fish.UI;

@@ -1,0 +1,117 @@
+using System;
+using System.Collections.Generic;
+using System.Diagnostics;
+using System.Reflection;
+using System.Threading;
+using Fish.UI;
+using Microsoft.Xna.Framework;
+using Microsoft.Xna.Framework.Input;
+using Xunit;
+
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+namespace Fish.Tests;
+
+/// <summary>
+/// The one Game1 of the test run, in a real window under Xvfb: input comes from xdotool (keys,
+/// typing, button presses) and Mouse.SetPosition, as a user's would, and each Frame() takes in the
+/// window's events and then steps the game once.
+/// </summary>
+internal static class Window
+{
+    public static readonly Game1 Game;
+
+    static Window()
+    {
+        Game = new Game1();
+        Game.RunOneFrame();
+        Xdo($"windowfocus --sync {Xdo("search --name ^Fish$").Trim()}");
+        Frame();
+    }
+
+    public static List<Creature> Creatures => Static<List<Creature>>(typeof(Game1), "creatures");
+
+    public static EditorMenu Editor => EditorMenu.Instance;
+
+    public static void Frame(int count = 1)
+    {
+        for (int i = 0; i < count; i++)
+        {
+            Thread.Sleep(30);
+            object platform = typeof(Game).GetField("Platform", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(Game);
+            platform.GetType().GetMethod("SdlRunLoop", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(platform, null);
+            Game.RunOneFrame();
+        }
+    }
+
+    public static string Xdo(string args)
+    {
+        ProcessStartInfo start = new ProcessStartInfo("xdotool", args) { RedirectStandardOutput = true };
+        using Process process = Process.Start(start);
+        string output = process.StandardOutput.ReadToEnd();
+        process.WaitForExit();
+        return output;
+    }
+
+    public static void Key(string keys)
+    {
+        Xdo($"key {keys}");
+        Frame(2);
+    }
+
+    public static void Type(string text)
+    {
+        Xdo($"type {text}");
+        Frame(2);
+    }
+
+    public static void Press(Vector2 at)
+    {
+        Mouse.SetPosition((int)at.X, (int)at.Y);
+        Xdo("mousedown 1");
+        Frame();
+    }
+
+    public static void Release()
+    {
+        Xdo("mouseup 1");
+        Frame();
+    }
+
+    public static void Click(Vector2 at)
+    {
+        Press(at);
+        Release();
+    }
+
+    /// <summary>Clicks the middle of one of the editor's controls, named as in EditorMenu.</summary>
+    public static void Click(string control)
+    {
+        UIElement element = Field<UIElement>(Editor, control);
+        Click(element.TopLeft + element.Scale / 2);
+    }
+
+    public static T Field<T>(object owner, string name)
+    {
+        return (T)owner.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(owner);
+    }
+
+    public static T Static<T>(Type owner, string name)
+    {
+        return (T)owner.GetField(name, BindingFlags.NonPublic | BindingFlags.Static).GetValue(null);
+    }
+
+    public static Creature Selected => Field<Creature>(Editor, "selectedCreature");
+
+    /// <summary>Selects a creature by pressing on its head, as a user does, and lets go.</summary>
+    public static void Select(Creature creature)
+    {
+        Click(creature.SegmentPosition(0));
+    }
+
+    /// <summary>Presses on empty space, which clears the selection.</summary>
+    public static void Deselect()
+    {
+        Click(new Vector2(5, 5));
+    }
+}
