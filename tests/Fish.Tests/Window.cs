@@ -25,7 +25,13 @@ internal static class Window
     {
         Game = new Game1();
         Game.RunOneFrame();
-        Xdo($"windowfocus --sync {Xdo("search --name ^Fish$").Trim()}");
+        // Without a window manager the window takes the keyboard only once it is shown and asked to.
+        string window = Xdo($"search --pid {Environment.ProcessId}").Trim();
+        for (int i = 0; i < 100 && Xdo("getwindowfocus").Trim() != window; i++)
+        {
+            Frame();
+            Xdo($"windowmap {window} windowfocus {window}");
+        }
         Frame();
     }
 
@@ -53,10 +59,16 @@ internal static class Window
         return output;
     }
 
+    /// <summary>Holds each key down for a frame, as a user's key press lasts longer than one.</summary>
     public static void Key(string keys)
     {
-        Xdo($"key {keys}");
-        Frame(2);
+        foreach (string key in keys.Split(' '))
+        {
+            Xdo($"keydown {key}");
+            Frame();
+            Xdo($"keyup {key}");
+            Frame();
+        }
     }
 
     public static void Type(string text)
