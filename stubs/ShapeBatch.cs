@@ -35,6 +35,7 @@ namespace ShapeUtils
                 device = graphicsDevice;
                 effect = new BasicEffect(device) { VertexColorEnabled = true };
                 layerBatch = new SpriteBatch(device);
+                layer = null;
             }
             Viewport viewport = device.Viewport;
             if (antialiasing && (layer == null || layer.Width != viewport.Width || layer.Height != viewport.Height))
