@@ -95,7 +95,7 @@ Partial Class frmFish
         Me.lblBaked.Font = New System.Drawing.Font("Microsoft Sans Serif", 36.0!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.lblBaked.Location = New System.Drawing.Point(0, 48)
         Me.lblBaked.Name = "lblBaked"
-        Me.lblBaked.Size = New System.Drawing.Size(496, 40)
+        Me.lblBaked.Size = New System.Drawing.Size(496, 56)
         Me.lblBaked.TabIndex = 3
         Me.lblBaked.Text = "BAKED!"
         Me.lblBaked.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -128,7 +128,7 @@ Partial Class frmFish
         Me.lblBurnt.ForeColor = System.Drawing.Color.Firebrick
         Me.lblBurnt.Location = New System.Drawing.Point(0, 48)
         Me.lblBurnt.Name = "lblBurnt"
-        Me.lblBurnt.Size = New System.Drawing.Size(496, 40)
+        Me.lblBurnt.Size = New System.Drawing.Size(496, 42)
         Me.lblBurnt.TabIndex = 7
         Me.lblBurnt.Text = "YOU DICK YOU BURNT IT!"
         Me.lblBurnt.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
