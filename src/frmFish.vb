@@ -16,12 +16,13 @@ Public Class frmFish
     Private skill As String
 
     Shared Sub Main()
+        Randomize()
         Application.Run(New frmFish)
     End Sub
 
-    Private Sub btnBake_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnBake.MouseEnter
-        ' Rolls 1 to 10 each time the pointer enters the button, since Rnd() is in [0, 1):
-        ' Int(0.37 * 10 + 1) = 4. A press by Enter alone reuses the last roll, which starts at 0.
+    Private Sub btnBake_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnBake.MouseEnter, btnBake.Enter
+        ' Rolls 1 to 10 each time the pointer or the focus enters the button, since Rnd() is in [0, 1):
+        ' Int(0.37 * 10 + 1) = 4. The focus enters it at the start and on each catch, so Enter alone rolls too.
         number = Int((Rnd() * 10) + 1)
     End Sub
 

@@ -89,6 +89,20 @@ Public NotInheritable Class FrmFishTests
     End Sub
 
     <Fact>
+    Public Sub PressingEnterAloneRollsEachFishAfresh()
+        Dim rolls As New HashSet(Of Integer)
+        For i = 1 To 40
+            form.AcceptButton.PerformClick()
+            Application.DoEvents()
+            rolls.Add(Integer.Parse(Find(Of Label)("lblCheck").Text))
+            form.AcceptButton.PerformClick()
+            Application.DoEvents()
+        Next
+        Assert.DoesNotContain(0, rolls)
+        Assert.Contains(rolls, Function(roll) roll > 5)
+    End Sub
+
+    <Fact>
     Public Sub CatchingANewFishBringsBackTheRawFish()
         Bake()
         Find(Of Button)("btnCatch").PerformClick()
