@@ -102,6 +102,8 @@ namespace Fish
         public void Reset()
         {
             stopwatch.Reset();
+            started = false;
+            frameStartTime = 0;
         }
 
         public override string ToString()

@@ -120,6 +120,7 @@ namespace Fish
 
         public bool Verify()
         {
+            if (Triangles.Count % 3 != 0) return false; // not good polygon
             for (int i = 0; i < Triangles.Count; i += 3)
             {
                 if ((Triangles[i] == Triangles[i + 1] || Triangles[i] == Triangles[i + 2]) || Triangles[i + 1] == Triangles[i + 2])
@@ -141,6 +142,7 @@ namespace Fish
         public bool Verify(out int code)
         {
             code = 0;
+            if (Triangles.Count % 3 != 0) { code = 4; return false; } // not good polygon
             for (int i = 0; i < Triangles.Count; i += 3)
             {
                 if ((Triangles[i] == Triangles[i + 1] || Triangles[i] == Triangles[i + 2]) || Triangles[i + 1] == Triangles[i + 2])

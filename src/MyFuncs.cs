@@ -43,7 +43,7 @@ namespace Fish
         }
         public static float AngleBetweenVectors(Vector2 a, Vector2 b, bool signed)
         {
-            return MathF.Acos(Math.Clamp(Vector2.Dot(a, b) / (a.Length() * b.Length()), -1, 1)) * (signed == true && a.X * b.Y - a.Y * b.X < 0 ? 1 : -1);
+            return MathF.Acos(Math.Clamp(Vector2.Dot(a, b) / (a.Length() * b.Length()), -1, 1)) * (signed == false || a.X * b.Y - a.Y * b.X < 0 ? 1 : -1);
         }
         public static Vector2 ConstrainDistance(Vector2 a, Vector2 b, float distance)
         {

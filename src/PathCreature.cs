@@ -37,6 +37,11 @@ namespace Fish
 
         public override void Update()
         {
+            if (path == null)
+            {
+                base.Update();
+                return;
+            }
             progress += speed / path.SegmentLength((int)progress);
             progress %= pathVectors.Count - 1;
             MoveCreature(path.CalculateSplinePoint((int)progress, progress % 1), 0);
@@ -62,7 +67,7 @@ namespace Fish
         }
         void UpdatePath()
         {
-            if (pathVectors.Count > 0) {
+            if (pathVectors.Count > 1) {
                  path = new Spline(pathVectors.ToArray());
             }
             else

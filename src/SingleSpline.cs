@@ -52,7 +52,6 @@ namespace Fish
                 }
             }
 
-            A[ACount * 3 - 3, ACount * 3 - 2] = -2;
             LightweightMatrixCSharp.MatrixD coefficients = A.Invert() * B;
 
             this.coefficients = new float[ACount * 4];

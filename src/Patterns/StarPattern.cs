@@ -65,7 +65,7 @@ namespace Fish.Patterns
 
         public override Pattern CopyPattern()
         {
-            return new StarPattern(AdjustedSquareRadius);
+            return new StarPattern(squareRadius / (MathF.Sqrt(2)/2)) { color = color, flipVertical = flipVertical, flipHorizontal = flipHorizontal };
         }
 
         private Mesh CreateMesh()
@@ -223,9 +223,9 @@ namespace Fish.Patterns
             {
                 for(int j=i+3; j<triangles.Length; j+=3) //for all following triangles
                 {
-                    if (!(triangles[i] != triangles[j] &&
-                          triangles[i + 1] != triangles[j + 1]) ||
-                        (triangles[i + 2] == triangles[j + 2]))
+                    if (triangles[i] == triangles[j] &&
+                        triangles[i + 1] == triangles[j + 1] &&
+                        triangles[i + 2] == triangles[j + 2])
                     {
                         Debug.WriteLine("repeat at " + i + "  " + j);
                     }

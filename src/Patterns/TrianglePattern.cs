@@ -31,7 +31,7 @@ namespace Fish.Patterns
             botConnection1 = Vector2.Lerp(triangleBotLeft, triangleBotRight, botConnectionDist);
             botConnection2 = Vector2.Lerp(triangleBotLeft, triangleBotRight, 1 - botConnectionDist);
 
-            if (topConnection) { Length = MathF.Abs(triangleBotRight.Y - topConnection1.Y); Length = MathF.Abs(triangleBotRight.Y - triangleTop.Y); }
+            if (topConnection) { Length = MathF.Abs(triangleBotRight.Y - topConnection1.Y); }
             else               { Length = MathF.Abs(triangleBotRight.Y - triangleTop.Y); }
 
             HighestY = topConnection1.Y;
@@ -51,7 +51,7 @@ namespace Fish.Patterns
 
         public override Pattern CopyPattern()
         {
-            return new TrianglePattern(topConnection, tConHeight, botConnection, bConDist);
+            return new TrianglePattern(topConnection, tConHeight, botConnection, bConDist) { color = color, flipVertical = flipVertical, flipHorizontal = flipHorizontal };
         }
 
         private Mesh CreateMesh()

@@ -57,13 +57,13 @@ namespace Fish.UI
                 if (held)
                     OnHold?.Invoke(sender);
             }
-            else if (MyFuncs.MouseRelease(1) && Contains(MyFuncs.MousePosition()))
+            else if (MyFuncs.MouseRelease(1))
             {
-                if (held && OnRelease != null)
+                if (held && OnRelease != null && Contains(MyFuncs.MousePosition()))
                 {
-                    held = false;
                     OnRelease.Invoke(sender);
                 }
+                held = false;
             }
         }
     }

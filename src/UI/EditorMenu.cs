@@ -375,9 +375,9 @@ internal class EditorMenu : Menu
         // The button's toggle state is the stored value; the label mirrors it as Yes/No.
         outlineButton.Toggled = !outlineButton.Toggled;
         outlineButton.Text = outlineButton.Toggled ? "Yes" : "No";
-        // Only the selected creature is updated here; Draw reads DoDrawOutline from the preview,
-        // which copies it in RedoDisplayCreature.
+        // Set on the preview directly as well, since Draw reads DoDrawOutline from the preview.
         selectedCreature.DoDrawOutline = outlineButton.Toggled;
+        displayCreature.DoDrawOutline = selectedCreature.DoDrawOutline;
     }
 
     /// <summary>

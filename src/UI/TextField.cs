@@ -42,16 +42,16 @@ namespace Fish.UI
             {
                 if (drawFill && Selected)
                 {
-                    ShapeBatch.Box(Position.X, Position.Y, Scale.X, Scale.Y, Color.Gray);
+                    ShapeBatch.Box(TopLeft.X, TopLeft.Y, Scale.X, Scale.Y, Color.Gray);
                 }
                 else if (drawFill)
                 {
-                    ShapeBatch.Box(Position.X, Position.Y, Scale.X, Scale.Y, fillColor);
+                    ShapeBatch.Box(TopLeft.X, TopLeft.Y, Scale.X, Scale.Y, fillColor);
                 }
 
                 if (drawBorder)
                 {
-                    ShapeBatch.BoxOutline(Position.X, Position.Y, Scale.X, Scale.Y, borderWidth, borderColor);
+                    ShapeBatch.BoxOutline(TopLeft.X, TopLeft.Y, Scale.X, Scale.Y, borderWidth, borderColor);
                 }
 
                 DrawText();
@@ -91,13 +91,13 @@ namespace Fish.UI
             }
 
             //release
-            else if (MyFuncs.MouseRelease(1) && this.Contains(MyFuncs.MousePosition()))
+            else if (MyFuncs.MouseRelease(1))
             {
-                if (held && OnRelease != null)
+                if (held && OnRelease != null && this.Contains(MyFuncs.MousePosition()))
                 {
                     OnRelease(sender);
-                    held = false;
                 }
+                held = false;
             }
         }
 
@@ -150,7 +150,7 @@ namespace Fish.UI
 
         private void BoundNumber()
         {
-            if (text == "" || text == null)
+            if (text == "" || text == null || text == ".")
             {
                 text = minValue.ToString();
             }

@@ -113,16 +113,16 @@ namespace Fish.UI
                 switch (textAlignHorizontal)
                 {
                     case HorizontalTextAlign.left:
-                        value = Position.X;
+                        value = TopLeft.X;
                         break;
                     case HorizontalTextAlign.center:
-                        value = Position.X + (Scale.X / 2) - (textDims.X / 2);
+                        value = TopLeft.X + (Scale.X / 2) - (textDims.X / 2);
                         break;
                     case HorizontalTextAlign.right:
-                        value = Position.X + Scale.X - textDims.X;
+                        value = TopLeft.X + Scale.X - textDims.X;
                         break;
                     default:
-                        value = Position.X;
+                        value = TopLeft.X;
                         break;
                 }
                 pos.X = value;
@@ -130,16 +130,16 @@ namespace Fish.UI
                 switch (textAlignVertical)
                 {
                     case VerticalTextAlign.top:
-                        value = Position.Y;
+                        value = TopLeft.Y;
                         break;
                     case VerticalTextAlign.center:
-                        value = Position.Y + (Scale.Y / 2) - (textDims.Y / 2);
+                        value = TopLeft.Y + (Scale.Y / 2) - (textDims.Y / 2);
                         break;
                     case VerticalTextAlign.bottom:
-                        value = Position.Y + Scale.Y - textDims.Y;
+                        value = TopLeft.Y + Scale.Y - textDims.Y;
                         break;
                     default:
-                        value = Position.Y;
+                        value = TopLeft.Y;
                         break;
                 }
                 pos.Y = value;

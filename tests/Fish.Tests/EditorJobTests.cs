@@ -217,6 +217,7 @@ public class EditorJobTests
         bool outline = Subject.DoDrawOutline;
         Window.Click("outlineButton");
         Assert.Equal(!outline, Subject.DoDrawOutline);
+        Assert.Equal(!outline, Window.Field<Creature>(Window.Editor, "displayCreature").DoDrawOutline);
         Window.Click("outlineButton");
 
         Assert.False(Window.Field<TextField>(Window.Editor, "speedField").interactible);

@@ -1,9 +1,11 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using System.Reflection;
 using Fish.Patterns;
 using Fish.UI;
 using Microsoft.Xna.Framework;
+using Microsoft.Xna.Framework.Input;
 using Xunit;
 
 namespace Fish.Tests;
@@ -38,6 +40,16 @@ public class RuleTests
         {
             Assert.Equal(radii[i].Y, spline.CalculateSplinePoint(i, 0), 2);
             Assert.Equal(radii[i + 1].Y, spline.CalculateSplinePoint(i, 1), 2);
+        }
+        // Slope and curvature along x match at each join, though the segments differ in width.
+        const float h = 0.001f;
+        for (int i = 0; i < spline.Segments - 1; i++)
+        {
+            float before = radii[i + 1].X - radii[i].X, after = radii[i + 2].X - radii[i + 1].X;
+            Assert.Equal(spline.CalculateSplineDeriv(i, 1) / before, spline.CalculateSplineDeriv(i + 1, 0) / after, 2);
+            float curvatureBefore = (spline.CalculateSplineDeriv(i, 1) - spline.CalculateSplineDeriv(i, 1 - h)) / h / (before * before);
+            float curvatureAfter = (spline.CalculateSplineDeriv(i + 1, h) - spline.CalculateSplineDeriv(i + 1, 0)) / h / (after * after);
+            Assert.Equal(curvatureBefore, curvatureAfter, 3);
         }
         Assert.Equal(35f, spline.SamplePoint(60f / 200f), 2);
     }
@@ -103,7 +115,86 @@ public class RuleTests
         Assert.Equal("7", whole.Text);
 
         whole.Text = ".";
-        Assert.Throws<Exception>(() => whole.GetValue());
-        Assert.Throws<Exception>(() => whole.MaxValue = 255f);
+        whole.MaxValue = 255f;
+        Assert.Equal("0", whole.Text);
+    }
+
+    [Fact]
+    public void ButtonsAndFieldsLetGoWhenTheMouseIsReleasedAnywhere()
+    {
+        _ = Window.Game;
+        Button button = new Button { Position = new Vector2(100, 100), Scale = new Vector2(50, 50) };
+        TextField field = new TextField { Position = new Vector2(100, 100), Scale = new Vector2(50, 50) };
+        bool heldOver = false;
+        button.OnHold += _ => heldOver = true;
+        // Pressed over the control and released away from it; then pressed elsewhere and moved onto it.
+        MouseAt(ButtonState.Released, 120);
+        MouseAt(ButtonState.Pressed, 120);
+        button.Update();
+        field.Update();
+        Assert.True(button.Held && field.Held);
+        MouseAt(ButtonState.Released, 300);
+        button.Update();
+        field.Update();
+        Assert.False(button.Held || field.Held);
+        MouseAt(ButtonState.Pressed, 300);
+        button.Update();
+        MouseAt(ButtonState.Pressed, 120);
+        button.Update();
+        Assert.False(heldOver);
+        MouseAt(ButtonState.Released, 120);
+        field.Selected = false;
+    }
+
+    private static void MouseAt(ButtonState left, int at)
+    {
+        FieldInfo previous = typeof(MyFuncs).GetField("preMS", BindingFlags.NonPublic | BindingFlags.Static);
+        FieldInfo current = typeof(MyFuncs).GetField("ms", BindingFlags.NonPublic | BindingFlags.Static);
+        previous.SetValue(null, current.GetValue(null));
+        current.SetValue(null, new MouseState(at, at, 0, left, ButtonState.Released, ButtonState.Released, ButtonState.Released, ButtonState.Released));
+    }
+
+    [Fact]
+    public void AnAnchoredFieldIsDrawnWithItsTextWhereItIsClicked()
+    {
+        _ = Window.Game;
+        TextField field = new TextField
+        {
+            anchorHorizontal = UIElement.AnchorHorizontal.right,
+            anchorVertical = UIElement.AnchorVertical.bottom,
+            Scale = new Vector2(120, 80),
+            Position = new Vector2(-700, -300),
+            drawBorder = false,
+            fillColor = Color.Yellow,
+            Text = "88",
+        };
+        List<UIElement> ui = Window.Static<List<UIElement>>(typeof(Game1), "UI");
+        ui.Add(field);
+        Window.Frame();
+        ui.Remove(field);
+        Assert.True(field.Contains(field.TopLeft + field.Scale / 2));
+
+        Color[] screen = new Color[1500 * 1000];
+        Window.Game.GraphicsDevice.GetBackBufferData(screen);
+        Rectangle box = field.ToRectangle();
+        Assert.Equal(field.fillColor, screen[(box.Top + 2) * 1500 + box.Left + 2]);
+        bool textInBox = false;
+        for (int y = box.Top; y < box.Bottom; y++)
+            for (int x = box.Left; x < box.Right; x++)
+                textInBox |= screen[y * 1500 + x] == field.textColor;
+        Assert.True(textInBox);
+    }
+
+    [Fact]
+    public void APathCreatureWithoutAPathOrWithOnePointStaysPut()
+    {
+        _ = Window.Game;
+        Vector2[] body = { new(0, 0), new(60, 0), new(120, 0) };
+        foreach (PathCreature creature in new[] { new PathCreature(body), new PathCreature(body, new[] { new Vector2(50, 50) }) })
+        {
+            Vector2 head = creature.SegmentPosition(0);
+            creature.Update();
+            Assert.Equal(head, creature.SegmentPosition(0));
+        }
     }
 }
