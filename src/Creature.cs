@@ -389,8 +389,7 @@ namespace Fish
 
             for (int i = 0; i < rez; i++)
             {
-                Vector2 point = PointOnLine(i / (float)(rez - 1));
-                points[i] = point;
+                points[i] = PointOnLine(i / (float)(rez - 1));
             }
 
             orthogonals = new Vector2[rez];

@@ -71,7 +71,7 @@ namespace Fish
         }
         public static Vector2 AngleToVector(float angle)
         {
-            return new Vector2((float)MathF.Cos(angle), (float)MathF.Sin(angle));
+            return new Vector2(MathF.Cos(angle), MathF.Sin(angle));
         }
         public static float VectorToAngle(Vector2 vector)
         {

@@ -29,7 +29,6 @@ namespace Fish
 
         public PathCreature(Vector2[] _segments,Vector2[] _pathVectors) : base(_segments)
         {
-            pathVectors = new List<Vector2>();
             pathVectors = _pathVectors.ToList();
             UpdatePath();
             creatureColor = new Color(90, 214, 133);

@@ -160,7 +160,7 @@ namespace Fish
                 direction = CalculateSplineDeriv(0, 0.00001f);
                 direction = new Vector2(-direction.Y, direction.X);
                 direction.Normalize();
-                return controlPoints[(int)t];
+                return controlPoints[0];
             }
             else if (t == 1)
             {

@@ -19,7 +19,6 @@ namespace Fish.Patterns
             List<int> newTriangles = new();
 
             int point_i = 0;
-            int tri_i = 0;
             float yOffset = 0;
 
             for (int i=0; i<patterns.Count; i++)
@@ -35,7 +34,6 @@ namespace Fish.Patterns
                 }
 
                 point_i += patterns[i].points.Length; 
-                tri_i += patterns[i].triangles.Length;
                 
                 if (i != patterns.Count-1) yOffset += patterns[i].LowestY - patterns[i+1].HighestY;
             }
@@ -67,7 +65,6 @@ namespace Fish.Patterns
         {
             List<Vector2> newPoints = new();
 
-            int point_i = 0;
             float yOffset = 0;
 
             for (int i=0; i<patterns.Count; i++)
@@ -77,8 +74,6 @@ namespace Fish.Patterns
                     newPoints.Add(patterns[i].points[j] + Vector2.UnitY * yOffset);
                 }
 
-                point_i += patterns[i].points.Length; 
-                
                 if (i != patterns.Count-1) yOffset += patterns[i].LowestY - patterns[i+1].HighestY;
             }
 

@@ -148,8 +148,7 @@ namespace Fish.Patterns
             this.points[pC+18-3] = squareBR;
 
             //create the mesh based on if the point is before or after the middle
-            int trh = 8;
-            for(int i=1; i<trh; i++)
+            for(int i=1; i<8; i++)
             {
                 float t = (i) / 8f;
                 this.points[i*2-1 + pC] = Vector2.Lerp(squareTR, squareBR, t);
@@ -190,8 +189,7 @@ namespace Fish.Patterns
             }
             #endregion
 
-            Mesh mesh = new Mesh(this.points, triangles);
-            return mesh;
+            return new Mesh(this.points, triangles);
         }
 
         public void DisplayMesh()

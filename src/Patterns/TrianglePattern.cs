@@ -115,9 +115,7 @@ namespace Fish.Patterns
                 triangles[^1] = points.Length-1;
             }
 
-            Mesh mesh = new Mesh(points, triangles);
-
-            return mesh;
+            return new Mesh(points, triangles);
         }
     }
 }

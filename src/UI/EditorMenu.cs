@@ -844,7 +844,7 @@ internal class EditorMenu : Menu
         }
         if (selectedCreature is PathCreature c)
         {
-            speedField.Text = ((PathCreature)selectedCreature).speed.ToString();
+            speedField.Text = c.speed.ToString();
         }
         else
         {
