@@ -238,9 +238,9 @@ namespace Fish
 
         }
 
-        public void MoveCreature(Vector2 positon, int seg)
+        public void MoveCreature(Vector2 position, int seg)
         {
-            segments[seg] = new CreatureSegment(positon, segments[seg].lengthToNext, segments[seg].radius);
+            segments[seg] = new CreatureSegment(position, segments[seg].lengthToNext, segments[seg].radius);
 
             for (int i = seg - 1; i >= 0; i--)
             {

@@ -51,8 +51,8 @@ namespace Fish
         }
         public static Vector2 ConstrainAngle(Vector2 v1, Vector2 v2, Vector2 v3, float angleConstraint, float length)
         {
-            float absAngle = (AngleBetweenVectors(v1, v2, v3, true));
-            if (MathF.Abs(absAngle) >= angleConstraint || float.IsNaN(absAngle))
+            float signedAngle = AngleBetweenVectors(v1, v2, v3, true);
+            if (MathF.Abs(signedAngle) >= angleConstraint || float.IsNaN(signedAngle))
             {
                 return v1;
             }

@@ -103,12 +103,12 @@ namespace Fish
         }
         internal Mesh CreatePathMesh(Vector2[] points, Vector2[] orthogonals, float radius)
         {
-            Vector2[] path = new Vector2[points.Length * 2];
+            Vector2[] vertices = new Vector2[points.Length * 2];
             int[] order = new int[3 * (2 * (points.Length - 1))];
             for (int i = 0; i < points.Length; i++)
             {
-                path[i * 2] = points[i] + orthogonals[i] * radius;
-                path[i * 2 + 1] = points[i] - orthogonals[i] * radius;
+                vertices[i * 2] = points[i] + orthogonals[i] * radius;
+                vertices[i * 2 + 1] = points[i] - orthogonals[i] * radius;
                 if (i != points.Length - 1)
                 {
                     order[i * 6] = i * 2;
@@ -119,7 +119,7 @@ namespace Fish
                     order[i * 6 + 5] = i * 2 + 3;
                 }
             }
-            return new Mesh(path, order);
+            return new Mesh(vertices, order);
         }
         Vector2[] SegmentPositions()
         {

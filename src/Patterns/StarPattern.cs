@@ -77,7 +77,7 @@ namespace Fish.Patterns
 
             #region create square mesh
             //create the ordered square points and tris
-            for (int i=0; i<9; i++)
+            for (int i=0; i<PointsPerSide; i++)
             {
                 float t = (i) / 8f;
                 this.points[i*2] = Vector2.Lerp(squareTL, squareBL, t);

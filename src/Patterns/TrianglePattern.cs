@@ -56,9 +56,7 @@ namespace Fish.Patterns
 
         private Mesh CreateMesh()
         {
-            bool tC = topConnection;
-
-            if (!tC)//no top connection, just the tri
+            if (!topConnection)//no top connection, just the tri
             {
                 points = new Vector2[PointsPerSide * 2 - 1];//49
                 triangles = new int[141];
@@ -73,10 +71,10 @@ namespace Fish.Patterns
             //and create the triangles along the way
             for (int i=0; i<PointsPerSide-1; i++) //0 - 23
             {
-                float a = !tC ? (i + 1) / (float)(PointsPerSide-1) : (i) / (float)(PointsPerSide-2);
+                float a = !topConnection ? (i + 1) / (float)(PointsPerSide-1) : (i) / (float)(PointsPerSide-2);
 
                 Vector2 p1, p2;
-                if (!tC)
+                if (!topConnection)
                 {
                     p1 = Vector2.Lerp(triangleTop, triangleBotLeft, a);
                     p2 = Vector2.Lerp(triangleTop, triangleBotRight, a);
@@ -106,7 +104,7 @@ namespace Fish.Patterns
                 }
             }
 
-            if (!tC)
+            if (!topConnection)
             {
                 points[^1] = triangleTop;
 

@@ -1202,7 +1202,7 @@ internal class EditorMenu : Menu
         elements.Add(sep2);
 
         // "Creature" label filling the band between the two dividers.
-        Panel creat = new()
+        Panel creatureLabel = new()
         {
             Scale = new Vector2(panel.Scale.X, sep1OffsetY * panel.Scale.Y),
             Position = new Vector2(panel.Left, sep1.Bottom),
@@ -1213,7 +1213,7 @@ internal class EditorMenu : Menu
             textAlignHorizontal = UIElement.HorizontalTextAlign.center,
             textAlignVertical = UIElement.VerticalTextAlign.center,
         };
-        elements.Add(creat);
+        elements.Add(creatureLabel);
 
         // Creature values
 
