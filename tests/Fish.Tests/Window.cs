@@ -115,15 +115,28 @@ internal static class Window
 
     public static Creature Selected => Field<Creature>(Editor, "selectedCreature");
 
-    /// <summary>Selects a creature by pressing on its head, as a user does, and lets go.</summary>
+    /// <summary>
+    /// Selects a creature by pressing on its head, as a user does, and lets go. The swimmer's head
+    /// can pass under another creature or out of the window, so, like a user, it tries again.
+    /// </summary>
     public static void Select(Creature creature)
     {
-        Click(creature.SegmentPosition(0));
+        for (int i = 0; i < 50 && Selected != creature; i++)
+        {
+            Deselect();
+            Frame(5);
+            Click(creature.SegmentPosition(0));
+        }
+        Assert.Same(creature, Selected);
     }
 
-    /// <summary>Presses on empty space, which clears the selection.</summary>
+    /// <summary>Presses on empty space, which clears the selection, again if the swimmer was passing there.</summary>
     public static void Deselect()
     {
-        Click(new Vector2(5, 5));
+        for (int i = 0; i == 0 || (i < 50 && Selected != null); i++)
+        {
+            Frame(i == 0 ? 0 : 5);
+            Click(new Vector2(5, 5));
+        }
     }
 }
