@@ -47,6 +47,16 @@ Public NotInheritable Class FrmFishTests
         Return False
     End Function
 
+    ''' <summary>The raw fish alone is shown, and "Bake Fish" is the button and the Enter key's.</summary>
+    Private Sub AssertReadyToBake()
+        Assert.True(Find(Of PictureBox)("picFishN").Visible)
+        Assert.False(Find(Of PictureBox)("picFishB").Visible OrElse Find(Of PictureBox)("picBurnt").Visible)
+        Assert.False(Find(Of Label)("lblBaked").Visible OrElse Find(Of Label)("lblBurnt").Visible)
+        Assert.True(Find(Of Button)("btnBake").Visible)
+        Assert.False(Find(Of Button)("btnCatch").Visible)
+        Assert.Same(Find(Of Button)("btnBake"), form.AcceptButton)
+    End Sub
+
     Private Sub SetCounts(fishCount As Integer, bakedCount As Integer, burntCount As Integer)
         For Each pair In {("fish", fishCount), ("baked", bakedCount), ("burnt", burntCount)}
             GetType(frmFish).GetField(pair.Item1, BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(form, pair.Item2)
@@ -57,11 +67,8 @@ Public NotInheritable Class FrmFishTests
     <Fact>
     Public Sub StartsWithTheBakeButtonAndTheRawFish()
         Assert.Equal("Fish Baking", form.Text)
-        Assert.True(Find(Of Button)("btnBake").Visible)
-        Assert.False(Find(Of Button)("btnCatch").Visible)
-        Assert.True(Find(Of PictureBox)("picFishN").Visible)
         Assert.NotNull(Find(Of PictureBox)("picFishN").Image)
-        Assert.Same(Find(Of Button)("btnBake"), form.AcceptButton)
+        AssertReadyToBake()
     End Sub
 
     <Fact>
@@ -107,12 +114,7 @@ Public NotInheritable Class FrmFishTests
         Bake()
         Find(Of Button)("btnCatch").PerformClick()
         Application.DoEvents()
-        Assert.True(Find(Of PictureBox)("picFishN").Visible)
-        Assert.False(Find(Of PictureBox)("picFishB").Visible OrElse Find(Of PictureBox)("picBurnt").Visible)
-        Assert.False(Find(Of Label)("lblBaked").Visible OrElse Find(Of Label)("lblBurnt").Visible)
-        Assert.True(Find(Of Button)("btnBake").Visible)
-        Assert.False(Find(Of Button)("btnCatch").Visible)
-        Assert.Same(Find(Of Button)("btnBake"), form.AcceptButton)
+        AssertReadyToBake()
     End Sub
 
     <Fact>
